@@ -51,6 +51,7 @@ Partial Class Form1
         Me.ListView1.TabIndex = 6
         Me.ListView1.UseCompatibleStateImageBehavior = False
         Me.ListView1.View = System.Windows.Forms.View.Details
+        Me.ListView1.Columns.Add("", 540)
         '
         'TextBox1
         '
