@@ -1,4 +1,3 @@
-Imports System.Text.Encoding
 Imports System.Net
 Imports System.IO
 Imports System.Text

@@ -52,25 +52,6 @@ Public Class DllMain
     End Function
 
     ''' <summary>
-    ''' This is a reserve dispatcher with no cases yet. Any act that reaches it gets the fixed reply
-    ''' text below. New actions can go here without changing the main Select.
-    ''' </summary>
-    Private Function BeiYongKuoZhan1(Conf As String) As String
-        Dim act As String = ""
-        act = FindStr(Conf, "<act>", "</act>", ",")
-
-        Dim result As String = ""
-        Select Case act.Trim().ToLower()
-
-
-            Case Else
-                result = "备用命令 以待扩展"
-        End Select
-
-        Return result
-    End Function
-
-    ''' <summary>
     ''' Places a spot order. The request needs exchange, APIKey, SKey, phrase, bia, bib, side,
     ''' ordType, sz and px tags. Each value is passed on as the text found, without parsing.
     ''' </summary>
