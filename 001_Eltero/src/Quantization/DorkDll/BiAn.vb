@@ -17,6 +17,7 @@ Public Class BiAn
     Private Secretkey As String
     Public Sub New(APIKeyx As String, SKeyx As String, phrasex As String)
         TDIO.OKHost = "https://api.binance.com" 'https://www.okex.com/api/v5
+        If Environ("BIAN_HOST") <> "" Then TDIO.OKHost = Environ("BIAN_HOST")
         TDIO.HttpProt = HttpProtocol.HttpS
         TDIO.OKACCESSKEY = APIKeyx
         TDIO.OKSecretkey = SKeyx

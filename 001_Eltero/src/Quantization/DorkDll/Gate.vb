@@ -20,6 +20,7 @@ Public Class Gate
     ''' </summary>
     Public Sub New(APIKeyx As String, SKeyx As String, phrasex As String)
         TDIO.OKHost = "https://api.gateio.ws"
+        If Environ("GATE_HOST") <> "" Then TDIO.OKHost = Environ("GATE_HOST")
         TDIO.HttpProt = HttpProtocol.HttpS
         TDIO.OKACCESSKEY = APIKeyx
         TDIO.OKSecretkey = SKeyx
