@@ -6,14 +6,14 @@ Public Class eNetGoExchange
 
     ''' <summary>
     ''' Returns the reply body, or the failure's message text when there is no reply. IsDebug 1
-    ''' passes the request and the reply to OutPut.
+    ''' passes the request and the reply to OutPut here, so TradesIO logs nothing of its own.
     ''' </summary>
     Public Shared Function DiaoYong(act As String, cfstr As ConfStr, IsDebug As Integer) As String
         Dim TDIO As New TradesIO
         TDIO.OKHost = Environ("ENETGO_HOST")
         TDIO.Method = "POST"
         TDIO.PostEncoding = System.Text.Encoding.UTF8
-        TDIO.IsDebug = IsDebug
+        TDIO.IsDebug = 0
         Dim body As String = "<act>" & act & "</act>" & cfstr.OutPut()
         If IsDebug = 1 Then OutPut("发送body=" & body)
         Dim rs As String = ""
