@@ -58,7 +58,7 @@ Public Class Form2
         ' Trimmed because PutText adds its own line break.
         message = message.Trim()
         Dim del As New Action(Of String)(AddressOf PutText)
-        Invoke(del, New Object() {message})
+        TextBox1.Invoke(del, New Object() {message})
     End Sub
 
     Private Sub PutText(ByVal text As String)
