@@ -12,6 +12,7 @@ Module Module1
         Dim SQLTXT As String = ""
         Dim SNow As DateTime = Now()
         Dim str2 As String = ""
+        Dim vals(parameters.Length - 1) As String
         For NewA = 0 To parameters.Length - 1
             ' A Nothing parameter throws here, since GetType needs an instance.
             gentype = parameters(NewA).GetType().Name
@@ -28,12 +29,12 @@ Module Module1
                 Case Else
                     SQLTXT = parameters(NewA)
             End Select
-            ' Replacement runs in index order, so an earlier value that contains a later
-            ' placeholder such as "{2}" gets replaced again. Placeholders with a format part, like
-            ' {0:N2}, are left as they are.
-            cmdText = Replace(cmdText, "{" & NewA & "}", SQLTXT)
+            vals(NewA) = SQLTXT
 
         Next
+        ' One pass over cmdText, so a value that holds a placeholder such as "{2}" stays as it is.
+        ' Placeholders with a format part, like {0:N2}, are left as they are.
+        cmdText = Regex.Replace(cmdText, "\{(\d+)\}", Function(m) vals(CInt(m.Groups(1).Value)))
 
         Return cmdText
     End Function
