@@ -60,7 +60,7 @@ Module Module2
         Dim mrr As String = ""
         mrr = FindStr(Conf, "<ext>", "</ext>", ",")
 
-        If mrr <> "a" Then Return BeiYongKuoZhan8(Conf)
+        If mrr <> "a" Then Return BeiYongKuoZhan3(Conf)
         Return BeiYongKuoZhan5(Conf)
 
     End Function

@@ -14,6 +14,7 @@ Public Class DllMainTests
     <Fact>
     Public Sub UnknownActGetsTheReserveAnswer()
         Assert.Equal("备用命令 以待扩展", New DllMain().DoSome("<act>nosuch</act>"))
+        Assert.Equal("备用命令 以待扩展", New DllMain().DoSome("<act>nosuch</act><ext>b</ext>"))
     End Sub
 
     <Fact>
