@@ -113,6 +113,7 @@ Public Class TradesIO
             myStream = myResponse.GetResponseStream()
             myReader = New StreamReader(myStream)
             retString = myReader.ReadToEnd()
+            myReader.Close()
             Dim ret As String
             ret = retString
             S = ret
@@ -182,6 +183,7 @@ Public Class TradesIO
             myStream = myResponse.GetResponseStream()
             myReader = New StreamReader(myStream)
             retString = myReader.ReadToEnd()
+            myReader.Close()
             Dim ret As String
             ret = retString
             S = ret
@@ -261,6 +263,7 @@ Public Class TradesIO
             myStream = myResponse.GetResponseStream()
             myReader = New StreamReader(myStream)
             retString = myReader.ReadToEnd()
+            myReader.Close()
             Dim ret As String
             ret = retString
             S = ret
@@ -323,6 +326,7 @@ Public Class TradesIO
             myStream = myResponse.GetResponseStream()
             myReader = New StreamReader(myStream)
             retString = myReader.ReadToEnd()
+            myReader.Close()
             Dim ret As String
             ret = retString
             S = ret
@@ -384,6 +388,7 @@ Public Class TradesIO
             myStream = myResponse.GetResponseStream()
             myReader = New StreamReader(myStream)
             retString = myReader.ReadToEnd()
+            myReader.Close()
             Dim ret As String
             ret = retString
             S = ret
@@ -454,6 +459,7 @@ Public Class TradesIO
             myStream = myResponse.GetResponseStream()
             myReader = New StreamReader(myStream)
             retString = myReader.ReadToEnd()
+            myReader.Close()
             Dim ret As String
             ret = retString
             S = ret
@@ -514,6 +520,7 @@ Public Class TradesIO
             myStream = myResponse.GetResponseStream()
             myReader = New StreamReader(myStream)
             retString = myReader.ReadToEnd()
+            myReader.Close()
             Dim ret As String
             ret = retString
             S = ret
@@ -579,6 +586,7 @@ Public Class TradesIO
             myStream = myResponse.GetResponseStream()
             myReader = New StreamReader(myStream)
             retString = myReader.ReadToEnd()
+            myReader.Close()
             Dim ret As String
             ret = retString
             S = ret
@@ -652,6 +660,7 @@ Public Class TradesIO
             ' reply become "?". Error replies are still read as UTF-8.
             myReader = New StreamReader(myStream, ReaderEncoding)
             retString = myReader.ReadToEnd()
+            myReader.Close()
             Dim ret As String
             ret = retString
             S = ret
