@@ -23,10 +23,10 @@ Public Class eNetGo
         cfstr.Add("bib", bib)
         cfstr.Add("side", side)
         cfstr.Add("ordType", ordType)
-        ' CStr formats the Double with the current culture. Under a comma-decimal culture, 0.5 is
-        ' sent as "0,5".
-        cfstr.Add("sz", CStr(sz))
-        cfstr.Add("px", CStr(px))
+        ' Sent as plain decimals with a point whatever the machine's culture: 0.5 as "0.5", 0.00005
+        ' as "0.00005".
+        cfstr.Add("sz", CDec(sz).ToString(CultureInfo.InvariantCulture))
+        cfstr.Add("px", CDec(px).ToString(CultureInfo.InvariantCulture))
 
         Dim rs As String = ""
         rs = eNetGoExchange.DiaoYong("tradeorde", cfstr, 0)
@@ -72,10 +72,17 @@ Public Class eNetGo
         Dim rs As String = ""
         rs = eNetGoExchange.DiaoYong("cancelorder", cfstr, 0)
 
+        Dim reseult As New WebSrvRet(Of String)
+        Dim ip As Integer = 0
+        ip = InStr(rs, "{")
+        If ip <= 0 Then
+            reseult.Code = 1
+            reseult.Code2 = CStr(1)
+            reseult.Msg = rs
+            Return reseult
+        End If
         Dim obj As eNetGoRet(Of String)
         obj = JsonToObj.Doit(Of eNetGoRet(Of String))(rs)
-
-        Dim reseult As New WebSrvRet(Of String)
 
         If obj.ret = "OK" Then
             reseult.Code = 0
@@ -103,9 +110,17 @@ Public Class eNetGo
         Dim rs As String = ""
         rs = eNetGoExchange.DiaoYong("findorder", cfstr, 0)
 
+        Dim reseult As New WebSrvRet(Of TrdOrder)
+        Dim ip As Integer = 0
+        ip = InStr(rs, "{")
+        If ip <= 0 Then
+            reseult.Code = 1
+            reseult.Code2 = CStr(1)
+            reseult.Msg = rs
+            Return reseult
+        End If
         Dim obj As eNetGoRet(Of eNetGoTrdRs)
         obj = JsonToObj.Doit(Of eNetGoRet(Of eNetGoTrdRs))(rs)
-        Dim reseult As New WebSrvRet(Of TrdOrder)
 
         If obj.ret = "OK" Then
             reseult.Code = 0
