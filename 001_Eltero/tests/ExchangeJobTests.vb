@@ -1,5 +1,8 @@
+Imports System.Globalization
 Imports System.Net
 Imports System.Net.Sockets
+Imports System.Threading
+Imports Eltero.Quantization.DorkDll
 Imports Xunit
 
 ''' <summary>
@@ -104,12 +107,46 @@ Public Class ExchangeJobTests
         Assert.Equal(9D, Math.Abs(CDec(s("fei"))))
     End Sub
 
+    ''' <summary>
+    ''' Amounts go out as plain decimals with a point, whatever their size or the machine's culture.
+    ''' </summary>
+    <Theory>
+    <InlineData("eNetGo")>
+    <InlineData("OKEX")>
+    <InlineData("BiAn")>
+    <InlineData("Gate")>
+    Public Sub AmountsAreSentAsPlainDecimals(ex As String)
+        Order(ex, "buy", "0.00005", "30000")
+        Assert.Equal(1.5D, CDec(Usdt(ex)("frozenBal")))
+        Dim culture As CultureInfo = Thread.CurrentThread.CurrentCulture
+        Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
+        Try
+            Order(ex, "buy", "0,5", "30000")
+        Finally
+            Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Assert.Equal(15001.5D, CDec(Usdt(ex)("frozenBal")))
+    End Sub
+
+    <Fact>
+    Public Sub BiAnPlacesAnOrderAfterACancelOnTheSameClient()
+        Dim bian As New BiAn("k1", "s1", "p1")
+        Dim id As String = bian.tradeorder("btc", "usdt", "buy", "limit", 0.5, 30000).data
+        Assert.Equal(0, bian.cancelorder("btc", "usdt", id).Code)
+        Assert.Equal(0, bian.tradeorder("btc", "usdt", "buy", "limit", 0.5, 30000).Code)
+    End Sub
+
+    ''' <summary>
+    ''' sz is the value in USDT: 30 at 30000 buys 30 / (0.0001 × 30000) = 10 contracts; a sell is
+    ''' a negative size.
+    ''' </summary>
     <Fact>
     Public Sub GateContractOrderIsPlacedFoundCancelled()
         Dim pair As String = "<bia>btc</bia><bib>usdt</bib>"
-        Dim placed As Dictionary(Of String, Object) = Ask("hyorder", "Gate", pair & "<side>buy</side><ordType>limit</ordType><sz>1</sz><px>30000</px>")
+        Assert.Equal(-5, Ask("hyorder", "Gate", pair & "<side>sell</side><ordType>limit</ordType><sz>15</sz><px>30000</px>")("size"))
+        Dim placed As Dictionary(Of String, Object) = Ask("hyorder", "Gate", pair & "<side>buy</side><ordType>limit</ordType><sz>30</sz><px>30000</px>")
         Assert.Equal("BTC_USDT", placed("contract"))
-        Assert.Equal(9, placed("size"))
+        Assert.Equal(10, placed("size"))
         Dim id As String = placed("id").ToString()
         Assert.Equal("open", Ask("hyfindorder", "Gate", pair & "<ordId>" & id & "</ordId>")("status"))
         Assert.Equal("cancelled", Ask("hycancelorder", "Gate", pair & "<ordId>" & id & "</ordId>")("finish_as"))

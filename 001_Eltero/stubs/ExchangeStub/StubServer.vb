@@ -407,8 +407,11 @@ Public Class StubServer
         Return BitConverter.ToString(bytes).Replace("-", "").ToLower()
     End Function
 
+    ''' <summary>
+    ''' Amounts as the exchanges take them: digits and a point, no exponent, no comma.
+    ''' </summary>
     Private Shared Function Dec(v As Object) As Decimal
-        Return Decimal.Parse(v.ToString(), NumberStyles.Float, CultureInfo.InvariantCulture)
+        Return Decimal.Parse(v.ToString(), NumberStyles.AllowDecimalPoint Or NumberStyles.AllowLeadingSign, CultureInfo.InvariantCulture)
     End Function
 
     Private Shared Function F(d As Decimal) As String

@@ -102,6 +102,7 @@ Public Class BiAn
         '创建BodyParams包括签名
         Dim Api1 As String = "/api/v3/order"
         TDIO.RequestPath = Api1
+        TDIO.Method = "POST"
         '需要发送的数据
         '"symbol=LTCBTC&side=BUY&type=LIMIT&timeInForce=GTC&quantity=1&price=0.1&recvWindow=5000&timestamp=1499827319559"
         Dim ccsymbol As String = bia.Trim.ToUpper & bib.Trim.ToUpper
@@ -114,8 +115,8 @@ Public Class BiAn
         BPar.add("type", ccordType)
         ' GTC is sent for every order type, whatever ordType holds.
         BPar.add("timeInForce", "GTC")
-        BPar.add("quantity", sz)
-        BPar.add("price", px)
+        BPar.add("quantity", CDec(sz).ToString(CultureInfo.InvariantCulture))
+        BPar.add("price", CDec(px).ToString(CultureInfo.InvariantCulture))
         ' The exchange accepts the request within 60000 ms of timestamp.
         BPar.add("recvWindow", 60000)
         BPar.add("timestamp", RestApi)
@@ -183,7 +184,7 @@ Public Class BiAn
         BPar.add("timestamp", RestApi)
         Dim qm As String = QianMing(BPar.OutPut)
         BPar.add("signature", qm)
-        ' Method stays DELETE on the shared TDIO after this call; the GET methods set their own
+        ' Method stays DELETE on the shared TDIO after this call; every other call sets its own
         ' Method again.
         TDIO.Method = "DELETE"
         Dim JSONRet As String = ""

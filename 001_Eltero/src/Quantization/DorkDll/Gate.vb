@@ -56,12 +56,12 @@ Public Class Gate
         Dim json1 As New JsonStr
         json1.add("currency_pair", insId)
         ' Every spot order goes out as a good-till-cancelled limit order on the spot account.
-        ' Price and amount are sent as text.
+        ' Price and amount are sent as text, plain decimals with a point.
         json1.add("type", "limit")
         json1.add("account", "spot")
         json1.add("side", sidex)
-        json1.add("amount", sz.ToString)
-        json1.add("price", px.ToString)
+        json1.add("amount", CDec(sz).ToString(CultureInfo.InvariantCulture))
+        json1.add("price", CDec(px).ToString(CultureInfo.InvariantCulture))
         json1.add("time_in_force", "gtc")
 
 
@@ -453,17 +453,19 @@ Public Class Gate
         Dim sidex As String = side.Trim.ToLower
         Dim ordTypex As String = ordType.Trim.ToUpper
 
-        ' The contract count is 20 / (0.0001 × 21322) = 20 / 2.1322 ≈ 9.38, rounded to 9. The
-        ' count comes from these constants alone, and it is sent as a whole number.
-        Dim valInCCY As Decimal = 20
+        ' sz is the order's value in USDT and one contract holds 0.0001 of the coin, so the count
+        ' is sz / (0.0001 × px): 20 at 21322 gives 20 / 2.1322 ≈ 9.38, rounded to 9. It is sent as
+        ' a whole number, negative for a sell.
+        Dim valInCCY As Decimal = sz
         Dim one As Decimal = 1 / (10 ^ 4)
-        Dim profx As Decimal = 21322
+        Dim profx As Decimal = px
         Dim valperSz As Decimal = one * profx
 
         Dim nsz As Decimal = valInCCY / valperSz
         nsz = Math2.Round(nsz, 0)
         Dim nszInt As Integer = 0
         nszInt = CInt(nsz)
+        If sidex = "sell" Then nszInt = -nszInt
 
         Dim TIMESTAMP As String = GateExGetUtcTimeStamp()
         TDIO.Method = "POST"
@@ -476,7 +478,7 @@ Public Class Gate
         Dim json1 As New JsonStr
         json1.add("contract", insId)
         json1.add("size", nszInt)
-        json1.add("price", px.ToString)
+        json1.add("price", CDec(px).ToString(CultureInfo.InvariantCulture))
         json1.add("tif", "gtc")
 
 

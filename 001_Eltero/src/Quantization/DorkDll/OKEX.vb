@@ -67,8 +67,8 @@ Public Class OKEX
         json1.add("tdMode", "cash")
         json1.add("side", side.Trim.ToLower)
         json1.add("ordType", ordType.Trim.ToLower)
-        json1.add("sz", sz.ToString)
-        json1.add("px", px.ToString)
+        json1.add("sz", CDec(sz).ToString(CultureInfo.InvariantCulture))
+        json1.add("px", CDec(px).ToString(CultureInfo.InvariantCulture))
         Return OrdPost("/api/v5/trade/order", json1)
     End Function
 
