@@ -24,27 +24,37 @@ Public Class Form1
 
         s.Bind(ipe)
         s.Listen(10)
-        ' Accept blocks the load handler until one client connects, so the window appears only
-        ' after that, and only this one client is ever served.
-        svr = s.Accept()
-        Console.WriteLine("client:" & svr.RemoteEndPoint.ToString)
 
+        ' The reader thread waits for the one client that is ever served, so the window shows at
+        ' once. It is a background thread, so it does not keep the program alive once closed.
         Dim trd As Thread = New Thread(AddressOf sockrec)
+        trd.IsBackground = True
         trd.Start()
 
     End Sub
 
+    Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        s.Close()
+        If svr IsNot Nothing Then svr.Close()
+    End Sub
+
     Private Sub sockrec()
-        Do
-            Dim data(1024) As Byte
-            Dim count As Integer = svr.Receive(data)
-            ' Zero bytes means the client closed its side, which ends the reader thread.
-            If count = 0 Then Exit Do
-            Dim stt As System.Text.Encoding = System.Text.Encoding.GetEncoding("gb2312")
-            data1 = stt.GetString(data, 0, count)
-            ' The list belongs to the UI thread, so each message is handed over with Invoke.
-            Invoke(New sockivo(AddressOf sockrecdata), data1)
-        Loop
+        Try
+            svr = s.Accept()
+            Console.WriteLine("client:" & svr.RemoteEndPoint.ToString)
+            Do
+                Dim data(1024) As Byte
+                Dim count As Integer = svr.Receive(data)
+                ' Zero bytes means the client closed its side, which ends the reader thread.
+                If count = 0 Then Exit Do
+                Dim stt As System.Text.Encoding = System.Text.Encoding.GetEncoding("gb2312")
+                data1 = stt.GetString(data, 0, count)
+                ' The list belongs to the UI thread, so each message is handed over with Invoke.
+                Invoke(New sockivo(AddressOf sockrecdata), data1)
+            Loop
+        Catch ex As Exception
+            ' A dropped connection, or closing the form, which closes the sockets, ends the thread.
+        End Try
     End Sub
 
     Delegate Sub sockivo(ByVal dt As String)
@@ -56,6 +66,7 @@ Public Class Form1
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+        If svr Is Nothing Then Exit Sub
         Dim data(1024) As Byte
         data = System.Text.Encoding.GetEncoding("gb2312").GetBytes(TextBox1.Text)
         svr.Send(data)

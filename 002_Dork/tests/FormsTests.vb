@@ -72,21 +72,36 @@ Public Class FormsTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Connects to Form1's port, trying again until the program listens.
+    ''' </summary>
+    Private Shared Function ConnectToForm1() As TcpClient
+        Do
+            Try
+                Return New TcpClient("127.0.0.1", 2000)
+            Catch ex As SocketException
+                Thread.Sleep(100)
+            End Try
+        Loop
+    End Function
+
+    ''' <summary>
+    ''' The client waits until Show has returned, or five seconds, so a form that waited for it
+    ''' would show late.
+    ''' </summary>
     <Fact>
     Public Sub Form1ChatsBothWaysWithOneClient()
-        ' Form1's Load waits for the client, so the client connects from another thread.
+        Dim shown As New ManualResetEventSlim()
         Dim connect As Task(Of TcpClient) = Task.Run(
             Function()
-                Do
-                    Try
-                        Return New TcpClient("127.0.0.1", 2000)
-                    Catch ex As SocketException
-                        Thread.Sleep(100)
-                    End Try
-                Loop
+                shown.Wait(5000)
+                Return ConnectToForm1()
             End Function)
         Dim f As New Form1()
+        Dim sw As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
         f.Show()
+        Assert.True(sw.ElapsedMilliseconds < 4000)
+        shown.Set()
         Dim items As ListView.ListViewItemCollection = CType(f.Controls("ListView1"), ListView).Items
         Dim box As TextBox = CType(f.Controls("TextBox1"), TextBox)
         Using cl As TcpClient = connect.Result
@@ -104,6 +119,25 @@ Public Class FormsTests
         End Using
         Thread.Sleep(300)
         f.Close()
+    End Sub
+
+    ''' <summary>
+    ''' The program as a user starts it: a client that drops the connection abruptly leaves it
+    ''' running.
+    ''' </summary>
+    <Fact>
+    Public Sub Form1OutlivesAClientThatDropsTheConnection()
+        Using p As Process = Process.Start(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Dork.exe"), "Form1")
+            Try
+                Dim cl As TcpClient = ConnectToForm1()
+                Send(cl, "bye")
+                cl.Client.LingerState = New LingerOption(True, 0)
+                cl.Client.Close()
+                Assert.False(p.WaitForExit(2000))
+            Finally
+                p.Kill()
+            End Try
+        End Using
     End Sub
 
 End Class
