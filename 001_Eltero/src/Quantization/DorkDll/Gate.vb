@@ -462,7 +462,7 @@ Public Class Gate
         Dim valperSz As Decimal = one * profx
 
         Dim nsz As Decimal = valInCCY / valperSz
-        nsz = Math2.Round(nsz, 0)
+        nsz = Math.Round(nsz, 0)
         Dim nszInt As Integer = 0
         nszInt = CInt(nsz)
         If sidex = "sell" Then nszInt = -nszInt
