@@ -116,7 +116,7 @@ Module Module1
         Loop
         Return OkStr
     End Function
-    Public Function BeiYongKuoZhanl(ByVal Conf As String) As String
+    Public Function BeiYongKuoZhan(ByVal Conf As String) As String
         Dim mrr As String = ""
         mrr = FindStr(Conf, "<ext>", "</ext>", ",")
 

@@ -45,7 +45,7 @@ Public Class DllMain
             Case "debug"
                 result = Me.debug(Conf)
             Case Else
-                result = BeiYongKuoZhanl(Conf)
+                result = BeiYongKuoZhan(Conf)
         End Select
 
         Return result
