@@ -97,7 +97,7 @@ Public Class BiAn
     Public Function tradeorder(bia As String, bib As String, side As String, ordType As String, sz As Double, px As Double) As WebSrvRet(Of String)
         ' The timestamp is taken before the parameters are built and must go into the signed
         ' string, so it is read once here.
-        Dim RestApi As String = UtcTimeStamp2() '这是时间戳
+        Dim TimeStamp As String = UtcTimeStamp2() '这是时间戳
         '创建BianPar之前必须定义好途经和方法
         '创建BodyParams包括签名
         Dim Api1 As String = "/api/v3/order"
@@ -119,7 +119,7 @@ Public Class BiAn
         BPar.add("price", CDec(px).ToString(CultureInfo.InvariantCulture))
         ' The exchange accepts the request within 60000 ms of timestamp.
         BPar.add("recvWindow", 60000)
-        BPar.add("timestamp", RestApi)
+        BPar.add("timestamp", TimeStamp)
         ' The signature covers BPar.OutPut exactly as it stands here, so every parameter must be
         ' added before this line and signature last; anything added after it is not signed.
         Dim qm As String = QianMing(BPar.OutPut)
@@ -173,7 +173,7 @@ Public Class BiAn
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function cancelorder(bia As String, bib As String, ordId As String) As WebSrvRet(Of String)
-        Dim RestApi As String = UtcTimeStamp2() '这是时间戳
+        Dim TimeStamp As String = UtcTimeStamp2() '这是时间戳
         Dim Api1 As String = "/api/v3/order"
         TDIO.RequestPath = Api1
         Dim ccsymbol As String = bia.Trim.ToUpper & bib.Trim.ToUpper
@@ -181,7 +181,7 @@ Public Class BiAn
         BPar.add("symbol", ccsymbol)
         BPar.add("orderId", ordId)
         BPar.add("recvWindow", 60000)
-        BPar.add("timestamp", RestApi)
+        BPar.add("timestamp", TimeStamp)
         Dim qm As String = QianMing(BPar.OutPut)
         BPar.add("signature", qm)
         ' Method stays DELETE on the shared TDIO after this call; every other call sets its own
@@ -232,7 +232,7 @@ Public Class BiAn
     Public Function findorder(bia As String, bib As String, ordId As String)
 
         TDIO.Method = "GET"
-        Dim RestApi As String = UtcTimeStamp2() '这是时间戳
+        Dim TimeStamp As String = UtcTimeStamp2() '这是时间戳
         ' The trailing "?" lets the signed query be appended straight onto the path at the
         ' RequestPath line.
         Dim Api1 As String = "/api/v3/order?"
@@ -241,7 +241,7 @@ Public Class BiAn
         BPar.add("symbol", ccsymbol)
         BPar.add("orderId", ordId)
         BPar.add("recvWindow", 60000)
-        BPar.add("timestamp", RestApi)
+        BPar.add("timestamp", TimeStamp)
         Dim qm As String = QianMing(BPar.OutPut)
         BPar.add("signature", qm)
         ' For GET the signed parameters travel in the path, not in a body.
@@ -289,13 +289,13 @@ Public Class BiAn
     ''' <remarks></remarks>
     Public Function getorderspending(bia As String, bib As String) As WebSrvRet(Of List(Of TrdOrder))
         TDIO.Method = "GET"
-        Dim RestApi As String = UtcTimeStamp2() '这是时间戳
+        Dim TimeStamp As String = UtcTimeStamp2() '这是时间戳
         Dim Api1 As String = "/api/v3/openOrders?"
         Dim ccsymbol As String = bia.Trim.ToUpper & bib.Trim.ToUpper
         Dim BPar As New BianPar
         BPar.add("symbol", ccsymbol)
         BPar.add("recvWindow", 60000)
-        BPar.add("timestamp", RestApi)
+        BPar.add("timestamp", TimeStamp)
         Dim qm As String = QianMing(BPar.OutPut)
         BPar.add("signature", qm)
         TDIO.RequestPath = Api1 & BPar.OutPut
@@ -412,14 +412,14 @@ Public Class BiAn
     ''' </summary>
     Public Function GetShouXueFei(bia As String, bib As String, ordId As String) As Decimal
         TDIO.Method = "GET"
-        Dim RestApi As String = UtcTimeStamp2() '这是时间戳
+        Dim TimeStamp As String = UtcTimeStamp2() '这是时间戳
         Dim Api1 As String = "/api/v3/myTrades?"
         Dim ccsymbol As String = bia.Trim.ToUpper & bib.Trim.ToUpper
         Dim BPar As New BianPar
         BPar.add("symbol", ccsymbol)
         BPar.add("orderId", ordId)
         BPar.add("recvWindow", 60000)
-        BPar.add("timestamp", RestApi)
+        BPar.add("timestamp", TimeStamp)
         Dim qm As String = QianMing(BPar.OutPut)
         BPar.add("signature", qm)
         TDIO.RequestPath = Api1 & BPar.OutPut
@@ -461,11 +461,11 @@ Public Class BiAn
     ''' <remarks></remarks>
     Public Function getbalances(bicode As String) As WebSrvRet(Of Balances)
         TDIO.Method = "GET"
-        Dim RestApi As String = UtcTimeStamp2() '这是时间戳
+        Dim TimeStamp As String = UtcTimeStamp2() '这是时间戳
         Dim Api1 As String = "/api/v3/account?"
         ' Parameters are written by hand in this order, and the signature is taken over this exact
         ' string, so the same string must be sent unchanged.
-        Dim ccbody As String = "timestamp=" & RestApi & "&recvWindow=60000"
+        Dim ccbody As String = "timestamp=" & TimeStamp & "&recvWindow=60000"
         Dim qm As String = QianMing(ccbody)
         TDIO.RequestPath = Api1 & ccbody & "&signature=" & qm
         Dim JSONRet As String = ""
@@ -542,13 +542,13 @@ Public Class BiAn
     ''' <remarks></remarks>
     Public Function getordershistory(bia As String, bib As String) As WebSrvRet(Of List(Of TrdOrder))
         TDIO.Method = "GET"
-        Dim RestApi As String = UtcTimeStamp2() '这是时间戳
+        Dim TimeStamp As String = UtcTimeStamp2() '这是时间戳
         Dim Api1 As String = "/api/v3/allOrders?"
         Dim ccsymbol As String = bia.Trim.ToUpper & bib.Trim.ToUpper
         Dim BPar As New BianPar
         BPar.add("symbol", ccsymbol)
         BPar.add("recvWindow", 60000)
-        BPar.add("timestamp", RestApi)
+        BPar.add("timestamp", TimeStamp)
         Dim qm As String = QianMing(BPar.OutPut)
         BPar.add("signature", qm)
         TDIO.RequestPath = Api1 & BPar.OutPut
