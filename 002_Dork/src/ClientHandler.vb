@@ -14,9 +14,9 @@ Public Class ClientHandler
 
     Public Event changetextval(ByVal message As String)
 
-    Public Sub Init(ByVal inClientSocket As TcpClient, ByVal clineNo As Integer)
+    Public Sub Init(ByVal inClientSocket As TcpClient, ByVal clientNo As Integer)
         clientSocket = inClientSocket
-        clNo = clineNo
+        clNo = clientNo
         networkStream = clientSocket.GetStream()
         th = New Thread(AddressOf doChat)
         th.IsBackground = True

@@ -10,7 +10,7 @@ Public Class Form2
     Dim th1 As Thread
     Dim client As ClientHandler
 
-    Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub Form2_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Try
             If client IsNot Nothing Then client.ExitSub()
             serverSocket.Stop()
