@@ -44,7 +44,7 @@ Module Module1
     ''' not numeric.
     ''' </summary>
     Public Function GetSqlDob(ByVal sqlstr As String, ByVal ParamArray parameters() As Object) As Double
-        Dim rr As New Object()
+        Dim rr As Object
         rr = OracleHelper.ExecuteScalar(sqlstr, parameters)
         If IsNothing(rr) = True OrElse rr Is DBNull.Value Then
             Return 0
@@ -57,7 +57,7 @@ Module Module1
     ''' Values beyond the Integer range throw OverflowException.
     ''' </summary>
     Public Function GetSqlInt(ByVal sqlstr As String, ByVal ParamArray parameters() As Object) As Integer
-        Dim rr As New Object()
+        Dim rr As Object
         rr = OracleHelper.ExecuteScalar(sqlstr, parameters)
         If IsNothing(rr) = True OrElse rr Is DBNull.Value Then
             Return 0
@@ -69,7 +69,7 @@ Module Module1
     ''' mrz is returned when there is no row or the value is NULL.
     ''' </summary>
     Public Function GetSqlInt2(ByVal sqlstr As String, ByVal mrz As Integer, ByVal ParamArray parameters() As Object) As Integer
-        Dim rr As New Object()
+        Dim rr As Object
         rr = OracleHelper.ExecuteScalar(sqlstr, parameters)
         If IsNothing(rr) = True OrElse rr Is DBNull.Value Then
             Return mrz
@@ -78,7 +78,7 @@ Module Module1
         End If
     End Function
     Public Function GetSqlStr(ByVal sqlstr As String, ByVal ParamArray parameters() As Object) As String
-        Dim rr As New Object()
+        Dim rr As Object
         rr = OracleHelper.ExecuteScalar(sqlstr, parameters)
         If IsNothing(rr) = True OrElse rr Is DBNull.Value Then
             Return ""

@@ -255,7 +255,6 @@ Public Class DllMain
         Dim Bicode As String = FindStr(Conf, "<bicode>", "</bicode>", ",")
 
         Dim ret As Object
-        Dim Res As String = ""
         Dim jpex As Object
         Select Case exc
             Case "eNetGo"

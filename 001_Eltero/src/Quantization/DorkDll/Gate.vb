@@ -78,7 +78,7 @@ Public Class Gate
         xi = InStr(ResponseString, "{")
         If xi <= 0 Then
             cpsRet2x.Code = 1
-            cpsRet2x.Code2 = CStr(1)
+            cpsRet2x.Code2 = "1"
             cpsRet2x.Msg = ResponseString
             Return cpsRet2x
         End If
@@ -89,7 +89,7 @@ Public Class Gate
             Dim bbb As GateErr
             bbb = JsonToObj.Doit(Of GateErr)(ResponseString)
             cpsRet2x.Code = 2
-            cpsRet2x.Code2 = CStr(2)
+            cpsRet2x.Code2 = "2"
             cpsRet2x.Msg = bbb.message
             Return cpsRet2x
         End If
@@ -98,7 +98,7 @@ Public Class Gate
         aaa = JsonToObj.Doit(Of GateTradeRet)(ResponseString)
 
         cpsRet2x.Code = 0
-        cpsRet2x.Code2 = CStr(0)
+        cpsRet2x.Code2 = "0"
         cpsRet2x.Msg = ""
         cpsRet2x.data = aaa.id     '返回提交后的订单id
 
@@ -128,7 +128,7 @@ Public Class Gate
         xi = InStr(ResponseString, "{")
         If xi <= 0 Then
             cpsRet2x.Code = 1
-            cpsRet2x.Code2 = CStr(1)
+            cpsRet2x.Code2 = "1"
             cpsRet2x.Msg = ResponseString
             Return cpsRet2x
         End If
@@ -137,7 +137,7 @@ Public Class Gate
             Dim bbb As GateErr
             bbb = JsonToObj.Doit(Of GateErr)(ResponseString)
             cpsRet2x.Code = 2
-            cpsRet2x.Code2 = CStr(2)
+            cpsRet2x.Code2 = "2"
             cpsRet2x.Msg = bbb.message
             Return cpsRet2x
         End If
@@ -146,7 +146,7 @@ Public Class Gate
         aaa = JsonToObj.Doit(Of GateTradeRet)(ResponseString)
 
         cpsRet2x.Code = 0
-        cpsRet2x.Code2 = CStr(0)
+        cpsRet2x.Code2 = "0"
         cpsRet2x.Msg = ""
         cpsRet2x.data = aaa.id     '返回提交后的订单id
         Return cpsRet2x
@@ -179,7 +179,7 @@ Public Class Gate
         xi = InStr(ResponseString, "{")
         If xi <= 0 Then
             cpsRet2x.Code = 1
-            cpsRet2x.Code2 = CStr(1)
+            cpsRet2x.Code2 = "1"
             cpsRet2x.Msg = ResponseString
             Return cpsRet2x
         End If
@@ -188,7 +188,7 @@ Public Class Gate
             Dim bbb As GateErr
             bbb = JsonToObj.Doit(Of GateErr)(ResponseString)
             cpsRet2x.Code = 2
-            cpsRet2x.Code2 = CStr(2)
+            cpsRet2x.Code2 = "2"
             cpsRet2x.Msg = bbb.message
             Return cpsRet2x
         End If
@@ -199,7 +199,7 @@ Public Class Gate
         Dim bbb2 As New TrdOrder
         bbb2 = GateTrdRsToBzTrd(bia.Trim.ToUpper, bib.Trim.ToUpper, aaa)
         cpsRet2x.Code = 0
-        cpsRet2x.Code2 = CStr(0)
+        cpsRet2x.Code2 = "0"
         cpsRet2x.Msg = ""
         cpsRet2x.data = bbb2
 
@@ -232,7 +232,7 @@ Public Class Gate
         ' otherwise be reported as Code 1 instead of an empty list.
         If ResponseString = "[]" Then
             cpsRet2x.Code = 0
-            cpsRet2x.Code2 = CStr(0)
+            cpsRet2x.Code2 = "0"
             cpsRet2x.Msg = ""
             cpsRet2x.data = trds
             Return cpsRet2x
@@ -242,7 +242,7 @@ Public Class Gate
         xi = InStr(ResponseString, "{")
         If xi <= 0 Then
             cpsRet2x.Code = 1
-            cpsRet2x.Code2 = CStr(1)
+            cpsRet2x.Code2 = "1"
             cpsRet2x.Msg = ResponseString
             Return cpsRet2x
         End If
@@ -252,7 +252,7 @@ Public Class Gate
             Dim bbb As GateErr
             bbb = JsonToObj.Doit(Of GateErr)(ResponseString)
             cpsRet2x.Code = 2
-            cpsRet2x.Code2 = CStr(2)
+            cpsRet2x.Code2 = "2"
             cpsRet2x.Msg = bbb.message
             Return cpsRet2x
         End If
@@ -263,7 +263,7 @@ Public Class Gate
         aaa = JsonToObj.Doit(Of List(Of GateTrdRs))(ResponseString)
         trds = GateListToBzList(bia.Trim.ToUpper, bib.Trim.ToUpper, aaa)
         cpsRet2x.Code = 0
-        cpsRet2x.Code2 = CStr(0)
+        cpsRet2x.Code2 = "0"
         cpsRet2x.Msg = ""
         cpsRet2x.data = trds
 
@@ -292,7 +292,7 @@ Public Class Gate
         xi = InStr(ResponseString, "{")
         If xi <= 0 Then
             cpsRet2x.Code = 1
-            cpsRet2x.Code2 = CStr(1)
+            cpsRet2x.Code2 = "1"
             cpsRet2x.Msg = ResponseString
             Return cpsRet2x
         End If
@@ -301,7 +301,7 @@ Public Class Gate
             Dim bbb As GateErr
             bbb = JsonToObj.Doit(Of GateErr)(ResponseString)
             cpsRet2x.Code = 2
-            cpsRet2x.Code2 = CStr(2)
+            cpsRet2x.Code2 = "2"
             cpsRet2x.Msg = bbb.message
             Return cpsRet2x
         End If
@@ -320,7 +320,7 @@ Public Class Gate
         aaa.bal = aaa.availBal + aaa.frozenBal
 
         cpsRet2x.Code = 0
-        cpsRet2x.Code2 = CStr(0)
+        cpsRet2x.Code2 = "0"
         cpsRet2x.Msg = ""
         cpsRet2x.data = aaa
         Return cpsRet2x
@@ -349,7 +349,7 @@ Public Class Gate
 
         If ResponseString = "[]" Then
             cpsRet2x.Code = 0
-            cpsRet2x.Code2 = CStr(0)
+            cpsRet2x.Code2 = "0"
             cpsRet2x.Msg = ""
             cpsRet2x.data = trds
             Return cpsRet2x
@@ -359,7 +359,7 @@ Public Class Gate
         xi = InStr(ResponseString, "{")
         If xi <= 0 Then
             cpsRet2x.Code = 1
-            cpsRet2x.Code2 = CStr(1)
+            cpsRet2x.Code2 = "1"
             cpsRet2x.Msg = ResponseString
             Return cpsRet2x
         End If
@@ -369,7 +369,7 @@ Public Class Gate
             Dim bbb As GateErr
             bbb = JsonToObj.Doit(Of GateErr)(ResponseString)
             cpsRet2x.Code = 2
-            cpsRet2x.Code2 = CStr(2)
+            cpsRet2x.Code2 = "2"
             cpsRet2x.Msg = bbb.message
             Return cpsRet2x
         End If
@@ -380,7 +380,7 @@ Public Class Gate
         aaa = JsonToObj.Doit(Of List(Of GateTrdRs))(ResponseString)
         trds = GateListToBzList(bia.Trim.ToUpper, bib.Trim.ToUpper, aaa)
         cpsRet2x.Code = 0
-        cpsRet2x.Code2 = CStr(0)
+        cpsRet2x.Code2 = "0"
         cpsRet2x.Msg = ""
         cpsRet2x.data = trds
 
@@ -408,7 +408,7 @@ Public Class Gate
 
         If JSONRet = "[]" Then
             cpsRet2x.Code = 0
-            cpsRet2x.Code2 = CStr(0)
+            cpsRet2x.Code2 = "0"
             cpsRet2x.Msg = ""
             cpsRet2x.data = trds
             Return cpsRet2x
@@ -418,7 +418,7 @@ Public Class Gate
         xi = InStr(JSONRet, "{")
         If xi <= 0 Then
             cpsRet2x.Code = 1
-            cpsRet2x.Code2 = CStr(1)
+            cpsRet2x.Code2 = "1"
             cpsRet2x.Msg = JSONRet
             Return cpsRet2x
         End If
@@ -428,7 +428,7 @@ Public Class Gate
             Dim bbb As GateErr
             bbb = JsonToObj.Doit(Of GateErr)(JSONRet)
             cpsRet2x.Code = 2
-            cpsRet2x.Code2 = CStr(2)
+            cpsRet2x.Code2 = "2"
             cpsRet2x.Msg = bbb.message
             Return cpsRet2x
         End If
@@ -437,7 +437,7 @@ Public Class Gate
         aaa = JsonToObj.Doit(Of List(Of GateTrdRs))(JSONRet)
         trds = GateListToBzList(bia.Trim.ToUpper, bib.Trim.ToUpper, aaa)
         cpsRet2x.Code = 0
-        cpsRet2x.Code2 = CStr(0)
+        cpsRet2x.Code2 = "0"
         cpsRet2x.Msg = ""
         cpsRet2x.data = trds
         Return cpsRet2x
@@ -488,8 +488,6 @@ Public Class Gate
         Dim p_signature As String = QianMing()
 
         Dim ResponseString As String = ""
-        If IsDebug = 1 Then
-        End If
         ResponseString = TDIO.GatePostRet(TDIO.RequestBody, p_signature)
         ' The futures calls return the raw reply text. They do not apply the Code 1 or Code 2
         ' checks used by the spot calls.
@@ -638,7 +636,6 @@ Public Class Gate
         sb.Append(bd + "" & vbLf & "")
         sb.Append(TDIO.TIMESTAMP)
         Dim sigin As String = sb.ToString
-        sig = ""
         sig = Crypto.HMACSHA512(sigin, Secretkey)
 
         Return sig

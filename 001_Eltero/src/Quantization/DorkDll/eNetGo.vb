@@ -32,13 +32,12 @@ Public Class eNetGo
         rs = eNetGoExchange.DiaoYong("tradeorde", cfstr, 0)
         Dim reseult As New WebSrvRet(Of String)
         Dim ip As Integer = 0
-        ip = 0
         ' InStr is 1-based and gives 0 when "{" is absent. A reply with no brace is taken to be
         ' non-JSON text and returned as the message with Code 1.
         ip = InStr(rs, "{")
         If ip <= 0 Then
             reseult.Code = 1
-            reseult.Code2 = CStr(1)
+            reseult.Code2 = "1"
             reseult.Msg = rs
             Return reseult
         End If
@@ -50,12 +49,12 @@ Public Class eNetGo
         ' number as text.
         If obj.ret = "OK" Then
             reseult.Code = 0
-            reseult.Code2 = CStr(0)
+            reseult.Code2 = "0"
             reseult.Msg = ""
             reseult.data = obj.vl
         Else
             reseult.Code = 2
-            reseult.Code2 = CStr(2)
+            reseult.Code2 = "2"
             reseult.Msg = obj.err
         End If
         Return reseult
@@ -77,7 +76,7 @@ Public Class eNetGo
         ip = InStr(rs, "{")
         If ip <= 0 Then
             reseult.Code = 1
-            reseult.Code2 = CStr(1)
+            reseult.Code2 = "1"
             reseult.Msg = rs
             Return reseult
         End If
@@ -86,12 +85,12 @@ Public Class eNetGo
 
         If obj.ret = "OK" Then
             reseult.Code = 0
-            reseult.Code2 = CStr(0)
+            reseult.Code2 = "0"
             reseult.Msg = ""
             reseult.data = obj.vl
         Else
             reseult.Code = 2
-            reseult.Code2 = CStr(2)
+            reseult.Code2 = "2"
             reseult.Msg = obj.err
         End If
         Return reseult
@@ -115,7 +114,7 @@ Public Class eNetGo
         ip = InStr(rs, "{")
         If ip <= 0 Then
             reseult.Code = 1
-            reseult.Code2 = CStr(1)
+            reseult.Code2 = "1"
             reseult.Msg = rs
             Return reseult
         End If
@@ -124,7 +123,7 @@ Public Class eNetGo
 
         If obj.ret = "OK" Then
             reseult.Code = 0
-            reseult.Code2 = CStr(0)
+            reseult.Code2 = "0"
             reseult.Msg = ""
             Dim eFrsItem As New TrdOrder
             ' The pair is normalised before mapping so the side test in eNgTrdRsToBzTrd compares
@@ -133,7 +132,7 @@ Public Class eNetGo
             reseult.data = eFrsItem
         Else
             reseult.Code = 2
-            reseult.Code2 = CStr(2)
+            reseult.Code2 = "2"
             reseult.Msg = obj.err
         End If
         Return reseult
@@ -151,11 +150,10 @@ Public Class eNetGo
 
 
         Dim ip As Integer = 0
-        ip = 0
         ip = InStr(rs, "{")
         If ip <= 0 Then
             reseult.Code = 1
-            reseult.Code2 = CStr(1)
+            reseult.Code2 = "1"
             reseult.Msg = rs
             Return reseult
         End If
@@ -164,7 +162,7 @@ Public Class eNetGo
         ' On an error reply, data is set to Nothing and no records are built.
         If obj.ret <> "OK" Then
             reseult.Code = 2
-            reseult.Code2 = CStr(2)
+            reseult.Code2 = "2"
             reseult.Msg = obj.err
             reseult.data = Nothing
             Return reseult
@@ -177,7 +175,7 @@ Public Class eNetGo
         ffList = eNgTrdRsListToBzList(bia.Trim.ToUpper, bib.Trim.ToUpper, liste)
 
         reseult.Code = 0
-        reseult.Code2 = CStr(0)
+        reseult.Code2 = "0"
         reseult.Msg = ""
         reseult.data = ffList
         Return reseult
@@ -194,11 +192,10 @@ Public Class eNetGo
         rs = eNetGoExchange.DiaoYong("getbalances", cfstr, 0)
         Dim reseult As New WebSrvRet(Of Balances)
         Dim ip As Integer = 0
-        ip = 0
         ip = InStr(rs, "{")
         If ip <= 0 Then
             reseult.Code = 1
-            reseult.Code2 = CStr(1)
+            reseult.Code2 = "1"
             reseult.Msg = rs
             Return reseult
         End If
@@ -206,7 +203,7 @@ Public Class eNetGo
         obj = JsonToObj.Doit(Of eNetGoRet(Of eNetGoyue))(rs)
         If obj.ret <> "OK" Then
             reseult.Code = 2
-            reseult.Code2 = CStr(2)
+            reseult.Code2 = "2"
             reseult.Msg = obj.err
             reseult.data = Nothing
             Return reseult
@@ -222,7 +219,7 @@ Public Class eNetGo
         ' availBal plus frozenBal.
         tEyue.bal = eyue.yue + eyue.lock
         reseult.Code = 0
-        reseult.Code2 = CStr(0)
+        reseult.Code2 = "0"
         reseult.Msg = ""
         reseult.data = tEyue
         Return reseult
@@ -243,11 +240,10 @@ Public Class eNetGo
 
 
         Dim ip As Integer = 0
-        ip = 0
         ip = InStr(rs, "{")
         If ip <= 0 Then
             reseult.Code = 1
-            reseult.Code2 = CStr(1)
+            reseult.Code2 = "1"
             reseult.Msg = rs
             Return reseult
         End If
@@ -255,7 +251,7 @@ Public Class eNetGo
         obj = JsonToObj.Doit(Of eNetGoRet(Of List(Of eNetGoTrdRs)))(rs)
         If obj.ret <> "OK" Then
             reseult.Code = 2
-            reseult.Code2 = CStr(2)
+            reseult.Code2 = "2"
             reseult.Msg = obj.err
             reseult.data = Nothing
             Return reseult
@@ -267,7 +263,7 @@ Public Class eNetGo
         ffList = eNgTrdRsListToBzList(bia.Trim.ToUpper, bib.Trim.ToUpper, liste)
 
         reseult.Code = 0
-        reseult.Code2 = CStr(0)
+        reseult.Code2 = "0"
         reseult.Msg = ""
         reseult.data = ffList
         Return reseult
