@@ -70,8 +70,6 @@ Public Class TradesIO
     ''' Sends the key, timestamp and passphrase headers but no signature.
     ''' </summary>
     Public Function OkGetJDRet() As String
-        Dim S As String = ""
-
         OkGetJDRet = ""
         Dim URL As String = ""
         URL = OKHost + RequestPath
@@ -114,10 +112,7 @@ Public Class TradesIO
             myReader = New StreamReader(myStream)
             retString = myReader.ReadToEnd()
             myReader.Close()
-            Dim ret As String
-            ret = retString
-            S = ret
-            OkGetJDRet = ret
+            OkGetJDRet = retString
         Catch ex As WebException
             ' An error body is returned in place of the reply, read as UTF-8, so callers tell
             ' success from failure only by parsing the text. With no reply at all (timeout,
@@ -143,8 +138,6 @@ Public Class TradesIO
     ''' what the server will see, which is empty for a GET, or the signature will not match.
     ''' </summary>
     Public Function OkGetRet() As String
-        Dim S As String = ""
-
         OkGetRet = ""
         Dim URL As String = ""
         URL = OKHost + RequestPath
@@ -184,10 +177,7 @@ Public Class TradesIO
             myReader = New StreamReader(myStream)
             retString = myReader.ReadToEnd()
             myReader.Close()
-            Dim ret As String
-            ret = retString
-            S = ret
-            OkGetRet = ret
+            OkGetRet = retString
         Catch ex As WebException
             Dim response As HttpWebResponse = ex.Response
             Dim Responsestring As String = ""
@@ -209,8 +199,6 @@ Public Class TradesIO
     ''' Signs the body passed in, not RequestBody.
     ''' </summary>
     Public Function OkPostRet(body As String) As String
-        Dim S As String = ""
-
         OkPostRet = ""
         Dim URL As String = ""
         URL = OKHost + RequestPath
@@ -264,10 +252,7 @@ Public Class TradesIO
             myReader = New StreamReader(myStream)
             retString = myReader.ReadToEnd()
             myReader.Close()
-            Dim ret As String
-            ret = retString
-            S = ret
-            OkPostRet = ret
+            OkPostRet = retString
         Catch ex As WebException
             Dim response As HttpWebResponse = ex.Response
             Dim Responsestring As String = ""
@@ -292,8 +277,6 @@ Public Class TradesIO
     ''' Same request as OkGetJDRet but without any key headers.
     ''' </summary>
     Public Function BianGetJDRet() As String
-        Dim S As String = ""
-
         BianGetJDRet = ""
         Dim URL As String = ""
         URL = OKHost + RequestPath
@@ -327,10 +310,7 @@ Public Class TradesIO
             myReader = New StreamReader(myStream)
             retString = myReader.ReadToEnd()
             myReader.Close()
-            Dim ret As String
-            ret = retString
-            S = ret
-            BianGetJDRet = ret
+            BianGetJDRet = retString
         Catch ex As WebException
             Dim response As HttpWebResponse = ex.Response
             Dim Responsestring As String = ""
@@ -353,8 +333,6 @@ Public Class TradesIO
     ''' needs must already be in RequestPath.
     ''' </summary>
     Public Function BianGetRet() As String
-        Dim S As String = ""
-
         BianGetRet = ""
         Dim URL As String = ""
         URL = OKHost + RequestPath
@@ -389,10 +367,7 @@ Public Class TradesIO
             myReader = New StreamReader(myStream)
             retString = myReader.ReadToEnd()
             myReader.Close()
-            Dim ret As String
-            ret = retString
-            S = ret
-            BianGetRet = ret
+            BianGetRet = retString
         Catch ex As WebException
             Dim response As HttpWebResponse = ex.Response
             Dim Responsestring As String = ""
@@ -412,8 +387,6 @@ Public Class TradesIO
     End Function
 
     Public Function BianPostRet(body As String) As String
-        Dim S As String = ""
-
         BianPostRet = ""
         Dim URL As String = ""
         URL = OKHost + RequestPath
@@ -460,10 +433,7 @@ Public Class TradesIO
             myReader = New StreamReader(myStream)
             retString = myReader.ReadToEnd()
             myReader.Close()
-            Dim ret As String
-            ret = retString
-            S = ret
-            BianPostRet = ret
+            BianPostRet = retString
         Catch ex As WebException
             Dim response As HttpWebResponse = ex.Response
             Dim Responsestring As String = ""
@@ -486,8 +456,6 @@ Public Class TradesIO
     ''' Same request as BianGetJDRet.
     ''' </summary>
     Public Function HuoBiGetJDRet() As String
-        Dim S As String = ""
-
         HuoBiGetJDRet = ""
         Dim URL As String = ""
         URL = OKHost + RequestPath
@@ -521,10 +489,7 @@ Public Class TradesIO
             myReader = New StreamReader(myStream)
             retString = myReader.ReadToEnd()
             myReader.Close()
-            Dim ret As String
-            ret = retString
-            S = ret
-            HuoBiGetJDRet = ret
+            HuoBiGetJDRet = retString
         Catch ex As WebException
             Dim response As HttpWebResponse = ex.Response
             Dim Responsestring As String = ""
@@ -548,8 +513,6 @@ Public Class TradesIO
     ''' OKSecretkey.
     ''' </summary>
     Public Function GateGetRet(sign As String) As String
-        Dim S As String = ""
-
         GateGetRet = ""
         Dim URL As String = ""
         ' The "?" is always added, so an empty RequestString leaves a URL ending in "?".
@@ -587,10 +550,7 @@ Public Class TradesIO
             myReader = New StreamReader(myStream)
             retString = myReader.ReadToEnd()
             myReader.Close()
-            Dim ret As String
-            ret = retString
-            S = ret
-            GateGetRet = ret
+            GateGetRet = retString
         Catch ex As WebException
             Dim response As HttpWebResponse = ex.Response
             Dim Responsestring As String = ""
@@ -609,8 +569,6 @@ Public Class TradesIO
         Return GateGetRet
     End Function
     Public Function GatePostRet(body As String, sign As String) As String
-        Dim S As String = ""
-
         GatePostRet = ""
         Dim URL As String = ""
         URL = OKHost + RequestPath
@@ -661,10 +619,7 @@ Public Class TradesIO
             myReader = New StreamReader(myStream, ReaderEncoding)
             retString = myReader.ReadToEnd()
             myReader.Close()
-            Dim ret As String
-            ret = retString
-            S = ret
-            GatePostRet = ret
+            GatePostRet = retString
         Catch ex As WebException
             Dim response As HttpWebResponse = ex.Response
             Dim Responsestring As String = ""
