@@ -43,8 +43,8 @@ Public Structure Balances
     Public bal As Decimal
 End Structure
 ''' <summary>
-''' Each call returns a WebSrvRet whose Code follows the rule there: above zero is success, below
-''' zero is failure.
+''' Each call returns a WebSrvRet whose Code follows the rule there: 0 is success, 1 a reply that
+''' is not JSON, 2 a refusal by the exchange.
 ''' </summary>
 Public Interface Iexchange
     Function tradeorder(bia As String, bib As String, side As String, ordType As String, sz As Double, px As Double) As WebSrvRet(Of String)
@@ -55,7 +55,7 @@ Public Interface Iexchange
     Function getordershistory(bia As String, bib As String) As WebSrvRet(Of List(Of TrdOrder))
 End Interface
 Public Structure WebSrvRet(Of T)
-    '无论任何接口,Code>0表示成功,Code<0表示失败
+    '无论任何接口,Code=0表示成功,1表示返回的不是JSON,2表示交易所拒绝
     Public Code As Integer
     Public Code2 As String
     Public Msg As String
