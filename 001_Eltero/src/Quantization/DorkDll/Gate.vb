@@ -86,21 +86,21 @@ Public Class Gate
         ' with the exchange message. Only replies that pass both tests are parsed as data.
         xi = InStr(ResponseString, "label")
         If xi > 0 Then
-            Dim bbb As GateErr
-            bbb = JsonToObj.Doit(Of GateErr)(ResponseString)
+            Dim errRet As GateErr
+            errRet = JsonToObj.Doit(Of GateErr)(ResponseString)
             cpsRet2x.Code = 2
             cpsRet2x.Code2 = "2"
-            cpsRet2x.Msg = bbb.message
+            cpsRet2x.Msg = errRet.message
             Return cpsRet2x
         End If
 
-        Dim aaa As GateTradeRet
-        aaa = JsonToObj.Doit(Of GateTradeRet)(ResponseString)
+        Dim tradeRet As GateTradeRet
+        tradeRet = JsonToObj.Doit(Of GateTradeRet)(ResponseString)
 
         cpsRet2x.Code = 0
         cpsRet2x.Code2 = "0"
         cpsRet2x.Msg = ""
-        cpsRet2x.data = aaa.id     '返回提交后的订单id
+        cpsRet2x.data = tradeRet.id     '返回提交后的订单id
 
         Return cpsRet2x
     End Function
@@ -134,21 +134,21 @@ Public Class Gate
         End If
         xi = InStr(ResponseString, "label")
         If xi > 0 Then
-            Dim bbb As GateErr
-            bbb = JsonToObj.Doit(Of GateErr)(ResponseString)
+            Dim errRet As GateErr
+            errRet = JsonToObj.Doit(Of GateErr)(ResponseString)
             cpsRet2x.Code = 2
             cpsRet2x.Code2 = "2"
-            cpsRet2x.Msg = bbb.message
+            cpsRet2x.Msg = errRet.message
             Return cpsRet2x
         End If
 
-        Dim aaa As GateTradeRet
-        aaa = JsonToObj.Doit(Of GateTradeRet)(ResponseString)
+        Dim tradeRet As GateTradeRet
+        tradeRet = JsonToObj.Doit(Of GateTradeRet)(ResponseString)
 
         cpsRet2x.Code = 0
         cpsRet2x.Code2 = "0"
         cpsRet2x.Msg = ""
-        cpsRet2x.data = aaa.id     '返回提交后的订单id
+        cpsRet2x.data = tradeRet.id     '返回提交后的订单id
         Return cpsRet2x
 
     End Function
@@ -185,23 +185,23 @@ Public Class Gate
         End If
         xi = InStr(ResponseString, "label")
         If xi > 0 Then
-            Dim bbb As GateErr
-            bbb = JsonToObj.Doit(Of GateErr)(ResponseString)
+            Dim errRet As GateErr
+            errRet = JsonToObj.Doit(Of GateErr)(ResponseString)
             cpsRet2x.Code = 2
             cpsRet2x.Code2 = "2"
-            cpsRet2x.Msg = bbb.message
+            cpsRet2x.Msg = errRet.message
             Return cpsRet2x
         End If
 
 
-        Dim aaa As GateTrdRs
-        aaa = JsonToObj.Doit(Of GateTrdRs)(ResponseString)
-        Dim bbb2 As New TrdOrder
-        bbb2 = GateTrdRsToBzTrd(bia.Trim.ToUpper, bib.Trim.ToUpper, aaa)
+        Dim trdRs As GateTrdRs
+        trdRs = JsonToObj.Doit(Of GateTrdRs)(ResponseString)
+        Dim bzTrd As New TrdOrder
+        bzTrd = GateTrdRsToBzTrd(bia.Trim.ToUpper, bib.Trim.ToUpper, trdRs)
         cpsRet2x.Code = 0
         cpsRet2x.Code2 = "0"
         cpsRet2x.Msg = ""
-        cpsRet2x.data = bbb2
+        cpsRet2x.data = bzTrd
 
         Return cpsRet2x
     End Function
@@ -249,19 +249,19 @@ Public Class Gate
 
         xi = InStr(ResponseString, "label")
         If xi > 0 Then
-            Dim bbb As GateErr
-            bbb = JsonToObj.Doit(Of GateErr)(ResponseString)
+            Dim errRet As GateErr
+            errRet = JsonToObj.Doit(Of GateErr)(ResponseString)
             cpsRet2x.Code = 2
             cpsRet2x.Code2 = "2"
-            cpsRet2x.Msg = bbb.message
+            cpsRet2x.Msg = errRet.message
             Return cpsRet2x
         End If
 
 
-        Dim aaa As New List(Of GateTrdRs)
+        Dim trdList As New List(Of GateTrdRs)
 
-        aaa = JsonToObj.Doit(Of List(Of GateTrdRs))(ResponseString)
-        trds = GateListToBzList(bia.Trim.ToUpper, bib.Trim.ToUpper, aaa)
+        trdList = JsonToObj.Doit(Of List(Of GateTrdRs))(ResponseString)
+        trds = GateListToBzList(bia.Trim.ToUpper, bib.Trim.ToUpper, trdList)
         cpsRet2x.Code = 0
         cpsRet2x.Code2 = "0"
         cpsRet2x.Msg = ""
@@ -298,31 +298,31 @@ Public Class Gate
         End If
         xi = InStr(ResponseString, "label")
         If xi > 0 Then
-            Dim bbb As GateErr
-            bbb = JsonToObj.Doit(Of GateErr)(ResponseString)
+            Dim errRet As GateErr
+            errRet = JsonToObj.Doit(Of GateErr)(ResponseString)
             cpsRet2x.Code = 2
             cpsRet2x.Code2 = "2"
-            cpsRet2x.Msg = bbb.message
+            cpsRet2x.Msg = errRet.message
             Return cpsRet2x
         End If
 
-        Dim pp1 As New List(Of GateYue)
-        pp1 = JsonToObj.Doit(Of List(Of GateYue))(ResponseString)
+        Dim yueList As New List(Of GateYue)
+        yueList = JsonToObj.Doit(Of List(Of GateYue))(ResponseString)
         ' Only the first account entry is used. An empty array "[]" has no "{" and has already
         ' come back as Code 1.
-        Dim p As GateYue = pp1(0)
-        Dim aaa As New Balances
-        aaa.bicode = p.currency
-        aaa.availBal = p.available
-        aaa.frozenBal = p.locked
+        Dim p As GateYue = yueList(0)
+        Dim balRet As New Balances
+        balRet.bicode = p.currency
+        balRet.availBal = p.available
+        balRet.frozenBal = p.locked
         ' The total is available plus locked, for example 500.61633622168 + 3000 =
         ' 3500.61633622168.
-        aaa.bal = aaa.availBal + aaa.frozenBal
+        balRet.bal = balRet.availBal + balRet.frozenBal
 
         cpsRet2x.Code = 0
         cpsRet2x.Code2 = "0"
         cpsRet2x.Msg = ""
-        cpsRet2x.data = aaa
+        cpsRet2x.data = balRet
         Return cpsRet2x
     End Function
 
@@ -366,19 +366,19 @@ Public Class Gate
 
         xi = InStr(ResponseString, "label")
         If xi > 0 Then
-            Dim bbb As GateErr
-            bbb = JsonToObj.Doit(Of GateErr)(ResponseString)
+            Dim errRet As GateErr
+            errRet = JsonToObj.Doit(Of GateErr)(ResponseString)
             cpsRet2x.Code = 2
             cpsRet2x.Code2 = "2"
-            cpsRet2x.Msg = bbb.message
+            cpsRet2x.Msg = errRet.message
             Return cpsRet2x
         End If
 
 
-        Dim aaa As New List(Of GateTrdRs)
+        Dim trdList As New List(Of GateTrdRs)
 
-        aaa = JsonToObj.Doit(Of List(Of GateTrdRs))(ResponseString)
-        trds = GateListToBzList(bia.Trim.ToUpper, bib.Trim.ToUpper, aaa)
+        trdList = JsonToObj.Doit(Of List(Of GateTrdRs))(ResponseString)
+        trds = GateListToBzList(bia.Trim.ToUpper, bib.Trim.ToUpper, trdList)
         cpsRet2x.Code = 0
         cpsRet2x.Code2 = "0"
         cpsRet2x.Msg = ""
@@ -425,17 +425,17 @@ Public Class Gate
 
         xi = InStr(JSONRet, "label")
         If xi > 0 Then
-            Dim bbb As GateErr
-            bbb = JsonToObj.Doit(Of GateErr)(JSONRet)
+            Dim errRet As GateErr
+            errRet = JsonToObj.Doit(Of GateErr)(JSONRet)
             cpsRet2x.Code = 2
             cpsRet2x.Code2 = "2"
-            cpsRet2x.Msg = bbb.message
+            cpsRet2x.Msg = errRet.message
             Return cpsRet2x
         End If
 
-        Dim aaa As New List(Of GateTrdRs)
-        aaa = JsonToObj.Doit(Of List(Of GateTrdRs))(JSONRet)
-        trds = GateListToBzList(bia.Trim.ToUpper, bib.Trim.ToUpper, aaa)
+        Dim trdList As New List(Of GateTrdRs)
+        trdList = JsonToObj.Doit(Of List(Of GateTrdRs))(JSONRet)
+        trds = GateListToBzList(bia.Trim.ToUpper, bib.Trim.ToUpper, trdList)
         cpsRet2x.Code = 0
         cpsRet2x.Code2 = "0"
         cpsRet2x.Msg = ""
